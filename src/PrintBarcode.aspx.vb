@@ -880,7 +880,7 @@ Partial Class PrintBarcode
                     dr("Qty") = qty
                     dt.Rows.Add(dr)
                     If qty <> 0 Then
-                        If i = 0 Then
+                        If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
                             sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
@@ -1266,7 +1266,7 @@ Partial Class PrintBarcode
                     End If
 
                     If qty <> 0 Then
-                        If i = 0 Then
+                        If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
                             sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
@@ -1374,7 +1374,7 @@ Partial Class PrintBarcode
                     End If
 
                     If qty <> 0 Then
-                        If i = 0 Then
+                        If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
                             sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
