@@ -13,14 +13,16 @@ trap 'exit 0' INT TERM
 sql() { mariadb -h127.0.0.1 -P3306 -upos -ppos pos "$@"; }
 
 if ! sql -e 'SELECT 1' >/dev/null 2>&1; then
+    admin=(mariadb -uroot)
     if ! mariadb-admin -h127.0.0.1 -P3306 ping >/dev/null 2>&1; then
         [ -d db/mysql ] || mariadb-install-db --user=root --datadir="$root/db" >"$run/install-db.log"
         mariadbd --user=root --datadir="$root/db" --socket="$run/mysql.sock" --port=3306 \
             --bind-address=127.0.0.1 --pid-file="$run/mariadb.pid" >"$run/mariadb.log" 2>&1 &
         pids+=($!)
         for _ in $(seq 60); do mariadb-admin --socket="$run/mysql.sock" ping >/dev/null 2>&1 && break; sleep 1; done
+        admin=(mariadb --socket="$run/mysql.sock" -uroot)
     fi
-    mariadb --socket="$run/mysql.sock" -uroot <<'SQL'
+    "${admin[@]}" <<'SQL'
 CREATE DATABASE IF NOT EXISTS pos CHARACTER SET utf8mb4;
 CREATE USER IF NOT EXISTS 'pos'@'127.0.0.1' IDENTIFIED BY 'pos';
 CREATE USER IF NOT EXISTS 'pos'@'localhost' IDENTIFIED BY 'pos';
