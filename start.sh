@@ -43,6 +43,7 @@ error_log $run/nginx-error.log;
 events {}
 http {
     access_log off;
+    client_max_body_size 4m;
     client_body_temp_path $run/nginx/body;
     fastcgi_temp_path $run/nginx/fastcgi;
     proxy_temp_path $run/nginx/proxy;

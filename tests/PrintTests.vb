@@ -19,6 +19,21 @@ Public Class PrintTests
     End Sub
 
     <Fact>
+    Public Sub PrintsFromADepartmentOf2000Materials()
+        Try
+            Browser.Sql("INSERT INTO materials SELECT 1000 + seq, 11, CONCAT('Z', LPAD(seq, 4, '0')), 'Bulk', NULL, 1, 0, 0 FROM seq_1_to_2000;")
+            Dim page As New Browser
+            page.Open("PrintBarcode.aspx?InvenID=1")
+            Assert.Equal(2000, page.Codes().Length)
+            page.Post("btnPrintBarcode", "chk=0", "chk=1", "txt_1_0=1", "txt_1_1=2")
+            page.Open(page.Popup())
+            Assert.Equal({"P001", "P002", "P002"}, page.Cells("<td class=""ProductCode"">([^<]*)</td>"))
+        Finally
+            Browser.LoadData()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PrintsMaterialLabels()
         Dim page As New Browser
         page.Open("PrintBarcode.aspx?InvenID=1")
