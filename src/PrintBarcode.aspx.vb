@@ -235,6 +235,7 @@ Partial Class PrintBarcode
             End If
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -857,7 +858,7 @@ Partial Class PrintBarcode
             dt.Columns.Add("Qty")
             If materialIdArray.Length > 0 Then
                 ''Creat dummy table
-                dummyTabaleBarcodeInfo = "dummymaterialdataforprintbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture)
+                dummyTabaleBarcodeInfo = "dummymaterialdataforprintbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture) & Guid.NewGuid().ToString("N").Substring(16)
                 sqlFixDummyTabaleBarcodeInfo = New StringBuilder
                 For i = 0 To materialIdArray.Length() - 1
                     If IsNumeric(Request.Form("txt_1_" & materialIdArray(i))) Then
@@ -882,7 +883,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
 
 
@@ -1017,7 +1018,7 @@ Partial Class PrintBarcode
                     If Not IsDBNull(dtDataBarcodeTemp.Rows(g)("BarcodeProductType")) Then
                         rowC("BarcodeProductType") = dtDataBarcodeTemp.Rows(g)("BarcodeProductType")
                     Else
-                        rowC("BarcodeProductType") = ""
+                        rowC("BarcodeProductType") = DBNull.Value
                     End If
                     If Not IsDBNull(dtDataBarcodeTemp.Rows(g)("BarcodeProductTypeName")) Then
                         rowC("BarcodeProductTypeName") = dtDataBarcodeTemp.Rows(g)("BarcodeProductTypeName")
@@ -1145,18 +1146,18 @@ Partial Class PrintBarcode
             For i As Integer = 0 To objData.Rows.Count - 1
                 sb.Append(vbCrLf & "<Row>")
                 sb.Append("<Cell><Data ss:Type=""String"">" & (i + 1) & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductCode") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductBarCode") & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("ProductCode")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("ProductBarCode")) & "</Data></Cell>")
                 sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductPrice") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductName1") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductName2") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("BarcodeProductTypeName") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("BarcodeAmount") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("BarcodeUnit") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("ProductTypeText") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("SupplierName") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("CompanyName") & "</Data></Cell>")
-                sb.Append("<Cell><Data ss:Type=""String"">" & objData.Rows(i)("CompanyAddress") & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("ProductName1")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("ProductName2")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("BarcodeProductTypeName")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("BarcodeAmount")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("BarcodeUnit")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("ProductTypeText")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("SupplierName")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("CompanyName")) & "</Data></Cell>")
+                sb.Append("<Cell><Data ss:Type=""String"">" & HttpUtility.HtmlEncode(objData.Rows(i)("CompanyAddress")) & "</Data></Cell>")
                 sb.Append("</Row>")
             Next
 
@@ -1247,7 +1248,7 @@ Partial Class PrintBarcode
 
             If materialIdArray.Length > 0 Then
                 ''Creat dummy table
-                dummyTabaleBarcodeInfo = "dummymaterialdataforexportbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture)
+                dummyTabaleBarcodeInfo = "dummymaterialdataforexportbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture) & Guid.NewGuid().ToString("N").Substring(16)
                 sqlFixDummyTabaleBarcodeInfo = New StringBuilder
                 For i = 0 To materialIdArray.Length() - 1
                     If IsNumeric(Request.Form("txt_1_" & materialIdArray(i))) Then
@@ -1268,7 +1269,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
                         Else
                             sqlFixDummyTabaleBarcodeInfo.Append(",(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
@@ -1355,7 +1356,7 @@ Partial Class PrintBarcode
             End If
             If materialIdArray.Length > 0 Then
                 ''Creat dummy table
-                dummyTabaleBarcodeInfo = "dummymaterialdataforprintbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture)
+                dummyTabaleBarcodeInfo = "dummymaterialdataforprintbarcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture) & Guid.NewGuid().ToString("N").Substring(16)
                 sqlFixDummyTabaleBarcodeInfo = New StringBuilder
                 For i = 0 To materialIdArray.Length() - 1
                     If IsNumeric(Request.Form("txt_1_" & materialIdArray(i))) Then
@@ -1376,7 +1377,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentNumber,DocumentLOT)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
 
 

@@ -31,8 +31,8 @@ Public Class DocumentTests
         page.Post("btnPrintBarcodeMaterial", "chk=0", "chk=1")
         page.Open(page.Popup())
         Assert.Equal({"M001", "M001", "M001", "M001", "M001", "V001", "V001"}, page.Cells("<td class=""MaterialCode"">([^<]*)</td>"))
-        Assert.Equal(Enumerable.Repeat("L7", 7), page.Cells("<td class=""DocumentNumber"">([^<]*)</td>"))
-        Assert.Equal(Enumerable.Repeat("LOT-A", 7), page.Cells("<td class=""DocumentLOT"">([^<]*)</td>"))
+        Assert.Equal(Enumerable.Repeat("LOT-A", 7), page.Cells("<td class=""DocumentNumber"">([^<]*)</td>"))
+        Assert.Equal(Enumerable.Repeat("L7", 7), page.Cells("<td class=""DocumentLOT"">([^<]*)</td>"))
     End Sub
 
     <Fact>

@@ -18,6 +18,20 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub ExportsADetailWithNoTypeAndNamesWithMarkup()
+        Try
+            Browser.Sql("UPDATE barcodedetail SET BarcodeProductType=NULL WHERE MaterialID=101; UPDATE products SET ProductName2='Pork & <fresh>' WHERE ProductID=501;")
+            Dim page As New Browser
+            page.Open("PrintBarcode.aspx?InvenID=1")
+            page.Post("btnExportToExcel", "chk=0", "txt_1_0=1")
+            Dim cells = XDocument.Parse(page.Html).Descendants().Where(Function(e) e.Name.LocalName = "Data").Select(Function(e) e.Value)
+            Assert.Equal({"1", "P001", "P8850001", "45.50", "หมูสด", "Pork & <fresh>"}, cells.Skip(13).Take(6))
+        Finally
+            Browser.LoadData()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NothingTickedAlertsWithNoDownload()
         Dim page As New Browser
         page.Open("PrintBarcode.aspx?InvenID=1")

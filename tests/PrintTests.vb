@@ -76,5 +76,9 @@ Public Class PrintTests
         page.Post("btnPrintBarcodeMaterial", "chk=0", "chk=1", "txt_1_1=1")
         page.Open(page.Popup())
         Assert.Equal({"M002"}, page.Cells("<td class=""MaterialCode"">([^<]*)</td>"))
+
+        page.Open("PrintBarcode.aspx?InvenID=1")
+        page.Post("btnExportToExcel", "chk=0", "chk=1", "txt_1_1=2")
+        Assert.Equal({"P002", "P002"}, page.Cells("<Row><Cell><Data ss:Type=""String"">\d+</Data></Cell><Cell><Data ss:Type=""String"">([^<]*)</Data>"))
     End Sub
 End Class

@@ -77,7 +77,7 @@ CREATE TABLE IF NOT EXISTS barcodedetail (
   ProductID INT NOT NULL,
   ProductSupplierID INT NULL,
   CompanyID INT NULL,
-  BarcodeProductType INT NOT NULL DEFAULT 0,
+  BarcodeProductType INT NULL,
   BarcodeProductTypeName VARCHAR(100) NULL,
   ProductTypeText VARCHAR(255) NULL,
   BarcodeAmount VARCHAR(50) NULL,
