@@ -128,11 +128,11 @@ Partial Class PrintBarcode
             If (Request.QueryString("from") Is Nothing) Then
                 LoadNewDocument(documentShopID, documentID, msgError)
                 LoadMaterialGroup(docData)
-                LoadMeterialDept(docData, ddlMaterialGroup.SelectedValue)
+                LoadMaterialDept(docData, ddlMaterialGroup.SelectedValue)
             Else
                 LoadNewDocument(documentShopID, documentID, msgError, docDataTemplate)
                 LoadMaterialGroup(docDataTemplate)
-                LoadMeterialDept(docDataTemplate, ddlMaterialGroup.SelectedValue)
+                LoadMaterialDept(docDataTemplate, ddlMaterialGroup.SelectedValue)
             End If
         End If
     End Sub
@@ -328,15 +328,15 @@ Partial Class PrintBarcode
                         End If
 
                     End If
-                    Dim vall As String = ""
+                    Dim valueAttribute As String = ""
                     If qty = 0 Then
-                        vall = " value="""""
+                        valueAttribute = " value="""""
                     Else
-                        vall = " value=""" & qty & """"
+                        valueAttribute = " value=""" & qty & """"
                     End If
                     sb.Append("<td>" & HttpUtility.HtmlEncode(barcode.ToString) & "</td>")
 
-                    sb.Append("<td style=""text-align:center;""><input class=""txtMV"" name=""txt_1_" & i & """ type=""text"" id=""txt_1_" & i & """ " & vall & " style=""width:100%;"" ><input name=""hdf_m1_" & i & """ type=""hidden"" id=""hdf_m1_" & i & """ value=""" & objData(i).MaterialID & """><input name=""hdf_u1_" & i & """ type=""hidden"" id=""hdf_u1_" & i & """ value=""" & objData(i).UnitSmallID & """><input name=""hdf_mtn1_" & i & """ type=""hidden"" id=""hdf_mtn1_" & i & """ value=""""><input name=""hdf_mtm1_" & i & """ type=""hidden"" id=""hdf_mtm1_" & i & """></td>")
+                    sb.Append("<td style=""text-align:center;""><input class=""txtMV"" name=""txt_1_" & i & """ type=""text"" id=""txt_1_" & i & """ " & valueAttribute & " style=""width:100%;"" ><input name=""hdf_m1_" & i & """ type=""hidden"" id=""hdf_m1_" & i & """ value=""" & objData(i).MaterialID & """><input name=""hdf_u1_" & i & """ type=""hidden"" id=""hdf_u1_" & i & """ value=""" & objData(i).UnitSmallID & """><input name=""hdf_mtn1_" & i & """ type=""hidden"" id=""hdf_mtn1_" & i & """ value=""""><input name=""hdf_mtm1_" & i & """ type=""hidden"" id=""hdf_mtm1_" & i & """></td>")
                     sb.Append("<td></td>")
                     sb.Append("</tr>")
                 Next
@@ -547,7 +547,7 @@ Partial Class PrintBarcode
 
     End Sub
 
-    Sub LoadMeterialDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialGroupID As Integer)
+    Sub LoadMaterialDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialGroupID As Integer)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
         Dim sortField As String = ""
@@ -592,11 +592,11 @@ Partial Class PrintBarcode
                 End If
         End Select
 
-        SearchMeterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
+        SearchMaterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
 
     End Sub
 
-    Sub LoadMeterialDept(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data, ByVal materialGroupID As Integer)
+    Sub LoadMaterialDept(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data, ByVal materialGroupID As Integer)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
         Dim sortField As String = ""
@@ -642,11 +642,11 @@ Partial Class PrintBarcode
                 End If
         End Select
 
-        SearchMeterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
+        SearchMaterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
 
     End Sub
 
-    Sub SearchMeterialByGroupAndDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialDept As Integer)
+    Sub SearchMaterialByGroupAndDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialDept As Integer)
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
@@ -664,7 +664,7 @@ Partial Class PrintBarcode
         End Select
 
     End Sub
-    Sub SearchMeterialByGroupAndDept(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data, ByVal materialDept As Integer)
+    Sub SearchMaterialByGroupAndDept(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data, ByVal materialDept As Integer)
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
@@ -755,12 +755,12 @@ Partial Class PrintBarcode
 
         If Request.QueryString("from") Is Nothing Then
             LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), sqlDoc)
-            LoadMeterialDept(docData, ddlMaterialGroup.SelectedValue)
-            SearchMeterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
+            LoadMaterialDept(docData, ddlMaterialGroup.SelectedValue)
+            SearchMaterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
         Else
             LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), sqlDoc, docDataTemplate)
-            LoadMeterialDept(docDataTemplate, ddlMaterialGroup.SelectedValue)
-            SearchMeterialByGroupAndDept(docDataTemplate, ddlMaterialDept.SelectedValue)
+            LoadMaterialDept(docDataTemplate, ddlMaterialGroup.SelectedValue)
+            SearchMaterialByGroupAndDept(docDataTemplate, ddlMaterialDept.SelectedValue)
         End If
 
 
@@ -772,10 +772,10 @@ Partial Class PrintBarcode
 
             If Request.QueryString("from") Is Nothing Then
                 LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), sqlDoc)
-                SearchMeterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
+                SearchMaterialByGroupAndDept(docData, ddlMaterialDept.SelectedValue)
             Else
                 LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), sqlDoc, docDataTemplate)
-                SearchMeterialByGroupAndDept(docDataTemplate, ddlMaterialDept.SelectedValue)
+                SearchMaterialByGroupAndDept(docDataTemplate, ddlMaterialDept.SelectedValue)
             End If
 
         End If
@@ -908,7 +908,7 @@ Partial Class PrintBarcode
                     script = ""
                     script = "window.open('" & HttpUtility.JavaScriptStringEncode("Report/CRPrintBarcode.aspx?dummyTabaleBarcodeInfo=" & dummyTabaleBarcodeInfo & pms_url) & "','printbarcode')"
                     Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
-                    LoadMeterialDept(docData, ddlMaterialGroup.SelectedValue)
+                    LoadMaterialDept(docData, ddlMaterialGroup.SelectedValue)
                 Else
                     Response.Redirect("Report/CRPrintBarcode.aspx?dummyTabaleBarcodeInfo=" & dummyTabaleBarcodeInfo & pms_url)
                 End If
@@ -929,7 +929,7 @@ Partial Class PrintBarcode
     End Sub
 
 
-    Function GenarateDataForExport(ByVal dummyTabaleBarcodeInfo As String) As DataTable
+    Function GenerateDataForExport(ByVal dummyTabaleBarcodeInfo As String) As DataTable
         Dim rowC As DataRow
         Dim dtXls As DataTable = New DataTable()
         Dim dtDataBarcodeTemp As DataTable
@@ -1285,7 +1285,7 @@ Partial Class PrintBarcode
                     strTableSqlMaterial = "CREATE TABLE IF NOT EXISTS " & dummyTabaleBarcodeInfo & "(MaterialID INT(11)NOT NULL DEFAULT'0',Qty DECIMAL(18,4) NOT NULL DEFAULT'0',DocumentNumber NVARCHAR(20)NULL,DocumentLOT NVARCHAR(20)NULL);"
                     objDB.sqlExecute(strTableSqlMaterial, objCnn)
                     objDB.sqlExecute(sqlFixDummyTabaleBarcodeInfo.ToString, objCnn)
-                    dtData = GenarateDataForExport(dummyTabaleBarcodeInfo)
+                    dtData = GenerateDataForExport(dummyTabaleBarcodeInfo)
                 End If
 
 
@@ -1294,15 +1294,15 @@ Partial Class PrintBarcode
                 If Not System.IO.Directory.Exists(dirName) Then
                     System.IO.Directory.CreateDirectory(dirName)
                 End If
-                Dim fileN As String = ""
-                fileN = "barcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture)
+                Dim fileName As String = ""
+                fileName = "barcode_" & dateNow.ToString("yyyyMMddHHmmss", formatCulture)
 
                 contents = getWorksheets(dtData)
                 Dim httpResponse = System.Web.HttpContext.Current.Response
                 httpResponse.ContentType = "text/csv"
                 httpResponse.Charset = "utf-8"
                 httpResponse.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
-                httpResponse.AppendHeader("Content-Disposition", "attachment; filename=" & fileN & ".xls")
+                httpResponse.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
                 httpResponse.Write(contents.ToString())
                 httpResponse.End()
             End If
