@@ -76,7 +76,7 @@ Partial Class PrintBarcode
         ClsWebInventory.Shops.InventoryDefault(objDB, objCnn, staffRoleID, invList, msgError)
         InvId = CInt(Request.QueryString("InvenID"))
 
-        If CDbl(Request.QueryString("InvenID")) = CDbl(1) Then
+        If CDbl(Request.QueryString("InvenID")) = 1 Then
             headHQOrBranch = 0
         Else
             headHQOrBranch = 1
@@ -271,20 +271,20 @@ Partial Class PrintBarcode
 
                     displayList = tpPage
 
-                    itemNOBegin = (tpPage - 1) * Convert.ToInt32(displayStatus)
+                    itemNOBegin = (tpPage - 1) * displayStatus
 
                 Else
 
-                    itemNOBegin = (displayList - 1) * Convert.ToInt32(displayStatus)
+                    itemNOBegin = (displayList - 1) * displayStatus
                 End If
 
                 If displayList = tpPage Then
 
-                    itemNOEnd = Convert.ToInt32(totalResult) - 1
+                    itemNOEnd = totalResult - 1
 
                 Else
 
-                    itemNOEnd = itemNOBegin + (Convert.ToInt32(displayStatus) - 1)
+                    itemNOEnd = itemNOBegin + (displayStatus - 1)
                 End If
 
                 For i = itemNOBegin To itemNOEnd
@@ -334,7 +334,7 @@ Partial Class PrintBarcode
                     Else
                         valueAttribute = " value=""" & qty & """"
                     End If
-                    sb.Append("<td>" & HttpUtility.HtmlEncode(barcode.ToString) & "</td>")
+                    sb.Append("<td>" & HttpUtility.HtmlEncode(barcode) & "</td>")
 
                     sb.Append("<td style=""text-align:center;""><input class=""txtMV"" name=""txt_1_" & i & """ type=""text"" id=""txt_1_" & i & """ " & valueAttribute & " style=""width:100%;"" ><input name=""hdf_m1_" & i & """ type=""hidden"" id=""hdf_m1_" & i & """ value=""" & objData(i).MaterialID & """><input name=""hdf_u1_" & i & """ type=""hidden"" id=""hdf_u1_" & i & """ value=""" & objData(i).UnitSmallID & """><input name=""hdf_mtn1_" & i & """ type=""hidden"" id=""hdf_mtn1_" & i & """ value=""""><input name=""hdf_mtm1_" & i & """ type=""hidden"" id=""hdf_mtm1_" & i & """></td>")
                     sb.Append("<td></td>")
@@ -363,20 +363,20 @@ Partial Class PrintBarcode
 
                     displayList = tpPage
 
-                    itemNOBegin = (tpPage - 1) * Convert.ToInt32(displayStatus)
+                    itemNOBegin = (tpPage - 1) * displayStatus
 
                 Else
 
-                    itemNOBegin = (displayList - 1) * Convert.ToInt32(displayStatus)
+                    itemNOBegin = (displayList - 1) * displayStatus
                 End If
 
                 If displayList = tpPage Then
 
-                    itemNOEnd = Convert.ToInt32(totalResult) - 1
+                    itemNOEnd = totalResult - 1
 
                 Else
 
-                    itemNOEnd = itemNOBegin + (Convert.ToInt32(displayStatus) - 1)
+                    itemNOEnd = itemNOBegin + (displayStatus - 1)
                 End If
 
                 For i = itemNOBegin To itemNOEnd
@@ -883,7 +883,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
 
 
@@ -1269,7 +1269,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
                         Else
                             sqlFixDummyTabaleBarcodeInfo.Append(",(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
@@ -1303,7 +1303,7 @@ Partial Class PrintBarcode
                 httpResponse.Charset = "utf-8"
                 httpResponse.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
                 httpResponse.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
-                httpResponse.Write(contents.ToString())
+                httpResponse.Write(contents)
                 httpResponse.End()
             End If
         Else
@@ -1377,7 +1377,7 @@ Partial Class PrintBarcode
                     If qty <> 0 Then
                         If sqlFixDummyTabaleBarcodeInfo.Length = 0 Then
 
-                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo.ToString & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
+                            sqlFixDummyTabaleBarcodeInfo.Append("INSERT INTO " & dummyTabaleBarcodeInfo & "(MaterialID,Qty,DocumentLOT,DocumentNumber)")
                             sqlFixDummyTabaleBarcodeInfo.Append("VALUES(" & materialId & "," & qty & ",'" & MySqlHelper.EscapeString(lotNumberNew.ToString) & "','" & MySqlHelper.EscapeString(documentNumberNew & "") & "')")
 
 
