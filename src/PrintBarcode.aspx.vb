@@ -177,10 +177,8 @@ Partial Class PrintBarcode
 
     Sub ShowReport(ByVal objData As List(Of POSInventoryPOROModule.ListMaterialDetail_Data))
         Dim checkAdd As String = ""
-        Dim condition As String = ""
         Dim tpPage As Integer = 0
         Dim totalResult As Integer = 0
-        Dim CheckMod As Integer = 0
         Dim itemNOBegin As Integer = 0
         Dim itemNOEnd As Integer = 0
         Dim displayList As Integer
@@ -204,7 +202,6 @@ Partial Class PrintBarcode
         checkAdd = requestFormID & ".aspx?selMaterial=1&ModeEdit=1&Action=" & ActionForm.LoadNewDocument & pms_url
 
 
-        condition = ""
         Dim j As Integer = 0
         Dim sb As New StringBuilder
         Dim dtMaterial As New DataTable
@@ -449,7 +446,6 @@ Partial Class PrintBarcode
     Sub LoadMaterialGroup(ByVal docData As POSInventoryPOROModule.Document_Data)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
-        Dim sortField As String = ""
         Dim listMaterialGroup As List(Of POSInventoryPOROModule.ListMaterialGroup_Data) = New List(Of POSInventoryPOROModule.ListMaterialGroup_Data)()
 
         ddlMaterialGroup.Items.Clear()
@@ -498,7 +494,6 @@ Partial Class PrintBarcode
     Sub LoadMaterialGroup(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
-        Dim sortField As String = ""
         Dim listMaterialGroup As List(Of POSInventoryPOROModule.ListMaterialGroup_Data) = New List(Of POSInventoryPOROModule.ListMaterialGroup_Data)()
 
         ddlMaterialGroup.Items.Clear()
@@ -550,7 +545,6 @@ Partial Class PrintBarcode
     Sub LoadMaterialDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialGroupID As Integer)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
-        Dim sortField As String = ""
         Dim listMaterialDept As List(Of POSInventoryPOROModule.ListMaterialDept_Data) = New List(Of POSInventoryPOROModule.ListMaterialDept_Data)()
 
         ddlMaterialDept.Items.Clear()
@@ -599,7 +593,6 @@ Partial Class PrintBarcode
     Sub LoadMaterialDept(ByVal docData As POSInventoryPOROModule.DocumentTemplate_Data, ByVal materialGroupID As Integer)
         Dim itemM As System.Web.UI.WebControls.ListItem
         Dim sortText As String = ""
-        Dim sortField As String = ""
         Dim listMaterialDept As List(Of POSInventoryPOROModule.ListMaterialDept_Data) = New List(Of POSInventoryPOROModule.ListMaterialDept_Data)()
 
         ddlMaterialDept.Items.Clear()
@@ -650,7 +643,6 @@ Partial Class PrintBarcode
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
-        Dim sortField As String = ""
 
         Select Case documentTypeID
             Case 12
@@ -668,7 +660,6 @@ Partial Class PrintBarcode
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
-        Dim sortField As String = ""
 
         Select Case documentTypeID
             Case 12
@@ -686,8 +677,6 @@ Partial Class PrintBarcode
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
-        Dim sortField As String = ""
-        Dim searchBy As String
 
         Select Case RdoSearch.SelectedValue
             Case 1
@@ -706,8 +695,6 @@ Partial Class PrintBarcode
 
         Dim listMaterialDetail As List(Of POSInventoryPOROModule.ListMaterialDetail_Data) = New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)()
         Dim sortText As String = ""
-        Dim sortField As String = ""
-        Dim searchBy As String
 
         Select Case RdoSearch.SelectedValue
             Case 1
@@ -822,7 +809,6 @@ Partial Class PrintBarcode
         Dim materialArray() As String
         Dim materialIdArray() As Integer
         Dim i As Integer
-        Dim sqlStr As String = ""
         Dim dr As DataRow
         Dim dt As DataTable
         Dim script As String = ""
@@ -898,14 +884,12 @@ Partial Class PrintBarcode
 
                 If sqlFixDummyTabaleBarcodeInfo.ToString <> "" Then
                     Dim strTableSqlMaterial As String = ""
-                    strTableSqlMaterial = ""
                     strTableSqlMaterial = "CREATE TABLE IF NOT EXISTS " & dummyTabaleBarcodeInfo & "(MaterialID INT(11)NOT NULL DEFAULT'0',Qty DECIMAL(18,4) NOT NULL DEFAULT'0',DocumentNumber NVARCHAR(20)NULL,DocumentLOT NVARCHAR(20)NULL);"
                     objDB.sqlExecute(strTableSqlMaterial, objCnn)
                     objDB.sqlExecute(sqlFixDummyTabaleBarcodeInfo.ToString, objCnn)
                 End If
 
                 If Request.QueryString("PB") Is Nothing Then
-                    script = ""
                     script = "window.open('" & HttpUtility.JavaScriptStringEncode("Report/CRPrintBarcode.aspx?dummyTabaleBarcodeInfo=" & dummyTabaleBarcodeInfo & pms_url) & "','printbarcode')"
                     Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
                     LoadMaterialDept(docData, ddlMaterialGroup.SelectedValue)
@@ -966,7 +950,6 @@ Partial Class PrintBarcode
         Dim m As Integer
         If dtDataBarcodeTemp.Rows.Count > 0 Then
             For g = 0 To dtDataBarcodeTemp.Rows.Count - 1
-                m = 0
                 m = CInt(dtDataBarcodeTemp.Rows(g)("qty"))
                 For h = 1 To m
                     rowC = dtXls.NewRow
@@ -1113,9 +1096,7 @@ Partial Class PrintBarcode
         Catch ex As Exception
 
         End Try
-        Dim resultData As DataTable
-        resultData = dtXls
-        Return resultData
+        Return dtXls
     End Function
     Public Function getWorksheets(ByVal objData As DataTable) As String
 
@@ -1165,9 +1146,7 @@ Partial Class PrintBarcode
 
             sb.Append(vbCrLf & "</Worksheet>")
         End If
-        Dim workbook As String = workbookTemplate
-        Dim worksheets As String = sb.ToString()
-        resultText = String.Format(workbook, worksheets)
+        resultText = String.Format(workbookTemplate, sb.ToString())
 
         Return resultText
     End Function
@@ -1201,9 +1180,7 @@ Partial Class PrintBarcode
         sbWorkbook.AppendFormat(" </Styles>{0}", Environment.NewLine)
         sbWorkbook.Append("{0}</Workbook>")
 
-        Dim workbookTemplate As String = sbWorkbook.ToString()
-
-        Return workbookTemplate
+        Return sbWorkbook.ToString()
     End Function
 
     Protected Sub btnExportToExcel_ServerClick(sender As Object, e As EventArgs) Handles btnExportToExcel.ServerClick
@@ -1217,7 +1194,6 @@ Partial Class PrintBarcode
         Dim materialArray() As String
         Dim materialIdArray() As Integer
         Dim i As Integer
-        Dim sqlStr As String = ""
         Dim loadDocType As Integer = 0
         Dim documentNumberNew As String = ""
         Dim lotNumberNew As String = ""
@@ -1281,7 +1257,6 @@ Partial Class PrintBarcode
                 Dim dtData As New DataTable
                 If sqlFixDummyTabaleBarcodeInfo.ToString <> "" Then
                     Dim strTableSqlMaterial As String = ""
-                    strTableSqlMaterial = ""
                     strTableSqlMaterial = "CREATE TABLE IF NOT EXISTS " & dummyTabaleBarcodeInfo & "(MaterialID INT(11)NOT NULL DEFAULT'0',Qty DECIMAL(18,4) NOT NULL DEFAULT'0',DocumentNumber NVARCHAR(20)NULL,DocumentLOT NVARCHAR(20)NULL);"
                     objDB.sqlExecute(strTableSqlMaterial, objCnn)
                     objDB.sqlExecute(sqlFixDummyTabaleBarcodeInfo.ToString, objCnn)
@@ -1325,7 +1300,6 @@ Partial Class PrintBarcode
         Dim materialArray() As String
         Dim materialIdArray() As Integer
         Dim i As Integer
-        Dim sqlStr As String = ""
         Dim script As String = ""
         Dim loadDocType As Integer = 0
         Dim documentNumberNew As String = ""
@@ -1390,7 +1364,6 @@ Partial Class PrintBarcode
 
                 If sqlFixDummyTabaleBarcodeInfo.ToString <> "" Then
                     Dim strTableSqlMaterial As String = ""
-                    strTableSqlMaterial = ""
                     strTableSqlMaterial = "CREATE TABLE IF NOT EXISTS " & dummyTabaleBarcodeInfo & "(MaterialID INT(11)NOT NULL DEFAULT'0',Qty DECIMAL(18,4) NOT NULL DEFAULT'0',DocumentNumber NVARCHAR(20)NULL,DocumentLOT NVARCHAR(20)NULL);"
                     objDB.sqlExecute(strTableSqlMaterial, objCnn)
                     objDB.sqlExecute(sqlFixDummyTabaleBarcodeInfo.ToString, objCnn)
@@ -1398,7 +1371,6 @@ Partial Class PrintBarcode
                 End If
 
                 If Request.QueryString("PB") Is Nothing Then
-                    script = ""
                     script = "window.open('" & HttpUtility.JavaScriptStringEncode("Report/CRPrintBarcodeMaterial.aspx?dummyTabaleBarcodeInfo=" & dummyTabaleBarcodeInfo & pms_url) & "','_blank')"
                     Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
                 Else
